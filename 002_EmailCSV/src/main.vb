@@ -1,0 +1,506 @@
+Imports System.Data
+Imports System.ServiceProcess
+Imports FirebirdSql.Data.FirebirdClient
+Imports System.Threading
+Imports System.IO
+Imports System.Configuration.Install
+
+Public Class main
+    Inherits System.ServiceProcess.ServiceBase
+
+    Public Const SERVICE_SOURCE As String = "ASI WebLink Reports Scheduler"
+    Private Shared sendDeliveryTime As DateTime
+    Private Shared senderEmail As String
+    Private Shared senderPassword As String
+    Private Shared returnemail As String
+    Private Shared portNumber As Integer
+    Private Shared smtpServer As String
+    Public Shared weblinkPortNumber As Integer
+    Public Shared autoStartWeblink As Object
+
+    Private Shared mainDBconnection As FbConnection
+    Private Shared foundItems As Integer
+
+    Public Shared LogFileName As String
+    Private Shared LogFilePath As String
+    Private Shared ConfigFile As String
+
+    Private Shared LogsFolder As DirectoryInfo
+
+    Private Shared evlMain As EventLog
+    Private Shared tDelegate As TimerCallback
+    Private Shared oTimer As Timer
+
+    'Required by the Component Designer
+    Private components As System.ComponentModel.IContainer
+
+    Private Shared exitFlag As Boolean
+    Private Shared doSSL As Boolean
+    Private Shared bArchiveOnly_noEmails As Boolean
+
+    Private Shared DEBUG_MODE_KEY_MILESTONES As Boolean
+    Private Shared DEBUG_MODE_LINE_DETAIL As Boolean
+    Private Shared DEBUG_MODE_TIMER_FIRE As Boolean
+    Private Shared DEBUG_MODE_DB As Boolean
+
+    Private Shared skipProcessing As Boolean
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Component Designer.
+        InitializeComponent()
+
+    End Sub
+
+    'UserService overrides dispose to clean up the component list.
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    ' The main entry point for the process
+    <MTAThread()> _
+    Shared Sub Main()
+        Dim ServicesToRun() As System.ServiceProcess.ServiceBase
+
+        ServicesToRun = New System.ServiceProcess.ServiceBase() {New main}
+
+        System.ServiceProcess.ServiceBase.Run(ServicesToRun)
+    End Sub
+
+    ' NOTE: The following procedure is required by the Component Designer
+    ' It can be modified using the Component Designer.  
+    ' Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container()
+        Me.ServiceName = "Service1"
+    End Sub
+
+    Protected Overrides Sub OnPause()
+        MyBase.OnPause()
+        Try
+            Diagnostics.EventLog.WriteEntry(SERVICE_SOURCE, "WebLink Automated Reports Scheduler paused")
+            ' Stopping the timer is what pauses the service; a run already in progress continues
+            ' until it ends.
+            oTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+        Catch ex As Exception
+            ' Don't throw new exceptions.
+        End Try
+    End Sub
+
+    Protected Overrides Sub OnContinue()
+        MyBase.OnContinue()
+        Try
+            Diagnostics.EventLog.WriteEntry(SERVICE_SOURCE, "WebLink Automated Reports Scheduler continuing")
+            ' Re-arms with the same interval the handler uses after each run.
+            oTimer.Change(TIMER_INTERVAL, TIMER_INTERVAL)
+        Catch ex As Exception
+            ' Don't throw new exceptions.
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Dispose of objects that need it here.
+    ''' </summary>
+    Protected Overrides Sub OnStop()
+        ' Attempt to log.  Ignore failures.
+        Try
+            Diagnostics.EventLog.WriteEntry(SERVICE_SOURCE, "WebLink Automated Reports Scheduler stopped")
+        Catch ex As Exception
+            ' Don't throw new exceptions.
+        End Try
+        ' Disposed after the log attempt, so a failed event log write does not leave the timer
+        ' running.
+        oTimer.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Timer callback. It makes sure WebLink is running, then sends or archives each due
+    ''' subscription, and always re-arms the timer on the way out.
+    ''' </summary>
+    Public Sub TimerEventProcessor(ByVal sender As Object)
+
+        Dim errorOutputReturnFromReport As String
+
+        Dim sSQL As String
+
+        Dim frequency As Double
+
+        Dim personalEmail As Boolean = False
+        Dim freqFilter As Double
+        Dim stimeFilter As String
+        Dim todayFilter As Date
+        Dim lastSendDate As Date
+        Dim bRestartWeblink As Boolean
+
+        Dim DaysBack As Integer
+
+        Dim bUseDefaultSpan As Boolean
+
+        Try
+            '******************* stop the timer
+            oTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
+            ' The log name carries month, day and year, so a new file starts each day.
+            LogFileName = LogFilePath & "EmailCSVsvc" & Format(Now, "_MM_dd_yyyy") & ".log"
+            ' Times show as two-digit hours plus the first letter of AM/PM in lower case, for
+            ' example "02:05:09p".
+            If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Entering timer handler" & Environment.NewLine)
+
+            ' Exit Sub inside Try still runs Finally, so the flag is cleared and the timer
+            ' re-armed on every path out of this handler.
+            If (skipProcessing = True) Then
+                Exit Sub
+            End If
+
+            ' Set before any slow work so a tick that overlaps this one returns at once instead of
+            ' running a second pass.
+            skipProcessing = True
+            bRestartWeblink = False
+
+            '*************** determine if WebLink is running as a service.  If it is, try to start it.
+            If (isServiceInstalled("weblinksvc")) Then
+                Try
+                    Dim serviceController As New ServiceProcess.ServiceController("weblinksvc")
+                    ' If the service is already running it counts as started. If it is stopped and
+                    ' auto-start is off, the flag stays False and the process check below decides.
+                    If Not (serviceController Is Nothing) AndAlso (serviceController.Status <> ServiceProcess.ServiceControllerStatus.Running) Then
+                        ' autoStartWeblink is an Object, so this test relies on a late-bound
+                        ' conversion to Boolean.
+                        If (autoStartWeblink) Then
+                            serviceController.Start()
+                            bRestartWeblink = True
+                            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": started WebLink service, exiting " & Environment.NewLine)
+                        End If
+                    Else
+                        bRestartWeblink = True
+                    End If
+                Catch ex As Exception
+                    bRestartWeblink = False
+
+                End Try
+            End If
+
+            ' After launching WebLink.exe, bRestartWeblink stays False, so this tick still ends at
+            ' the not-running check below and reports wait for the next tick.
+            If Not (bRestartWeblink) Then
+                Dim bstartWeblinkExe As Boolean = True
+                While (bstartWeblinkExe)
+                    ' A nonzero result under either process name counts as WebLink running.
+                    If (findOtherInstanceByName("WebLink") = 0) Then
+                        If (findOtherInstanceByName("WebLink.exe") = 0) Then
+                            If (autoStartWeblink) Then
+                                System.Diagnostics.Process.Start(ASI_FOLDER & "WebLink.exe")
+                                If (bstartWeblinkExe = True) Then
+                                    bstartWeblinkExe = False
+                                Else
+                                    File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & "Weblink Application is not running" & Environment.NewLine)
+                                    Exit Sub
+                                End If
+                            Else
+                                Exit While
+                            End If
+                        Else
+                            ' weblink is running
+                            bRestartWeblink = True
+                            Exit While
+                        End If
+                    Else
+                        bRestartWeblink = True
+                        Exit While
+                    End If
+                End While
+
+            End If
+
+            If Not (bRestartWeblink) Then
+                If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": WebLink is not running " & Environment.NewLine)
+                Exit Sub
+            Else
+                If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": WebLink is running " & Environment.NewLine)
+            End If
+
+            '************************************************************************
+            freqFilter = 0
+            stimeFilter = ""
+            ' One second past midnight today is the default cutoff when no delivery time is
+            ' configured.
+            todayFilter = New Date(Now.Year, Now.Month, Now.Day, 0, 0, 1)
+            ' Day-first text form of the cutoff, placed directly into the LASTSEND comparison.
+            stimeFilter = Format(todayFilter, "dd.MM.yyyy, HH:mm:ss")
+
+            ' A year after 1990 marks a configured delivery time. Only hour and minute are
+            ' compared: with 07:30 set, a 07:29 tick logs "too early" and a 07:30 tick uses today
+            ' 07:30:00 as the cutoff.
+            If (sendDeliveryTime.Year > 1990) Then
+                If (Now.Hour > sendDeliveryTime.Hour) Or (((Now.Hour = sendDeliveryTime.Hour) And (Now.Minute >= sendDeliveryTime.Minute))) Then
+                    stimeFilter = Format(todayFilter, "dd.MM.yyyy, ") & Format(sendDeliveryTime, "HH:mm:ss")
+                Else
+                    'time to send this report has not arrived yet
+                    personalEmail = True
+                End If
+            End If
+
+            ' The filter is today's day number plus 0.9, so a subscription is picked once the day
+            ' reaches its FREQINDEX. On the 7th it is 7.9, which admits 1.0, 7.1 and 7.6 and holds
+            ' back 15.0 and above.
+            freqFilter = Now.Day + 0.9
+
+            If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": freqFilter = " & freqFilter & ", stimefilter = " & stimeFilter & Environment.NewLine)
+
+            If (personalEmail = False) Then
+                Dim dbReader As FbDataReader
+
+                If (openDB(mainDBconnection)) Then
+
+                    ' FORCE_SEND = 1 sits outside the parentheses, so forced rows bypass the day,
+                    ' e-mail and last-send conditions.
+                    sSQL = "SELECT  LOCATION, FILENAME, FREQUENCY, SUBINDEX, USERS.USER_ID,  USERS.USER_EMAIL, FREQINDEX, LASTSEND, USE_DEFAULT_TIMESPAN, FORCE_SEND " &
+                            " FROM CSV_SUBSCRIPTIONS INNER JOIN USERS ON CSV_SUBSCRIPTIONS.USER_ID = USERS.USER_ID " &
+                            " WHERE ((FREQINDEX <= @freqFilter)  AND (NOT (USER_EMAIL IS NULL OR USER_EMAIL = ''))  " &
+                            "AND (LASTSEND IS NULL OR LASTSEND < '" & stimeFilter & "')) " &
+                            " OR (FORCE_SEND = 1) "
+
+                    Dim oCmd As FbCommand
+                    oCmd = New FbCommand(sSQL, mainDBconnection)
+                    oCmd.Parameters.AddWithValue("@freqFilter", freqFilter)
+                    If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": sSQL = " & sSQL & vbCrLf)
+
+                    dbReader = oCmd.ExecuteReader()
+                    While dbReader.Read()
+                        Dim sBlahTest As Object = dbReader.GetValue(0)
+                        Dim messageDirectory As String = sBlahTest.ToString
+                        Dim forceSend As Integer = 0
+
+                        If (Not IsDBNull(dbReader("FORCE_SEND"))) Then
+                            If (IsNumeric(dbReader("FORCE_SEND"))) Then
+                                forceSend = CInt(dbReader("FORCE_SEND"))
+                            End If
+                        End If
+
+                        If (IsDBNull(dbReader.GetValue(7))) Then
+                            ' A missing LASTSEND becomes a fixed early date, so it never matches
+                            ' today and is earlier than any half-month or month reference.
+                            lastSendDate = New Date(2011, 1, 1)
+                        Else
+                            lastSendDate = CDate(dbReader.GetValue(7))
+                        End If
+
+                        ' Unforced rows already sent today are skipped, which keeps later ticks on
+                        ' the same day from resending.
+                        If (forceSend = 0) And (Date.Compare(lastSendDate.Date, todayFilter.Date) = 0) Then
+
+                            'this report was already sent today, skip to next report
+                            GoTo skipSend
+
+                        Else
+                            If (DEBUG_MODE_LINE_DETAIL = True) And (bArchiveOnly_noEmails = False) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": """ & dbReader.GetValue(1) & """ emailed to " & dbReader.GetValue(5) & ", for " & dbReader.GetValue(4) & " (" & dbReader.GetValue(2) & ")" & vbCrLf)
+                            Dim bSendReport As Boolean
+
+                            Dim filterEBD2 As Date
+                            Dim LastDayOfPreviousMonth As Date
+
+                            ' Forced rows start as sendable. A FREQINDEX matching no Case keeps
+                            ' this value and DaysBack of 1.
+                            bSendReport = (forceSend <> 0)
+
+                            DaysBack = 1
+                            ' FREQINDEX (column 6), not FREQUENCY, drives both the schedule and
+                            ' the span passed to sendReport.
+                            frequency = CType(dbReader.GetValue(6), Double)
+
+                            bUseDefaultSpan = True
+                            ' Only a value of 0 turns the default span off; any other value keeps
+                            ' it on.
+                            If (dbReader.GetValue(8) = 0) Then bUseDefaultSpan = False
+
+                            Select Case dbReader.GetValue(6)
+                                Case 1.0 ' daily at a fixed time
+                                    bSendReport = True
+                                    DaysBack = 1
+
+                                Case 7.1 'monday
+                                    bSendReport = (forceSend <> 0) Or (Now.DayOfWeek = DayOfWeek.Monday)
+                                    DaysBack = 7
+
+                                Case 7.6 'saturday
+                                    bSendReport = (forceSend <> 0) Or (Now.DayOfWeek = DayOfWeek.Saturday)
+                                    DaysBack = 7
+
+                                Case 15.0 '1st and 16th of the month -> half of the days in the month
+                                    Dim daysInMonth As Integer
+                                    Dim day16 As Integer
+
+                                    daysInMonth = 31
+                                    ' 31 / 2 + 1 is 16.5, and CInt rounds halves to even, so day16
+                                    ' is 16 and both half-month spans below come out as 15 days.
+                                    day16 = CInt(daysInMonth / 2 + 1)
+
+                                    If (Now.Day = day16) Then
+                                        bSendReport = True
+                                        DaysBack = day16 - 1
+                                    Else
+                                        If (Now.Day = 1) Then
+                                            bSendReport = True
+                                            DaysBack = daysInMonth - day16
+                                        Else
+                                            ' On days 2 to 15 the reference date is the 16th of
+                                            ' this month; from the 17th on it stays the 1st.
+                                            Dim day16OfthisMonth As Date = New Date(Now.Year, Now.Month, 1)
+                                            If (day16 >= Now.Day) Then
+                                                day16OfthisMonth = New Date(Now.Year, Now.Month, day16)
+                                            End If
+                                            If (forceSend <> 0) Or (Date.Compare(lastSendDate.Date, day16OfthisMonth.Date) < 0) Then
+                                                'CANDIDATE: last send date is before the 16 of this month
+                                                bSendReport = True
+                                                DaysBack = 16
+                                            End If
+                                        End If
+                                    End If
+
+                                Case 30.0 '1 month
+                                    ' A send is due when the last send falls in an earlier month
+                                    ' or year than today.
+                                    bSendReport = (forceSend <> 0) Or ((lastSendDate.Date < Now.Date) And ((lastSendDate.Year < Now.Year) Or (lastSendDate.Month < Now.Month)))
+                                    filterEBD2 = New Date(Now.Year, Now.Month, 1)
+                                    ' Going back 7 days from the 1st always lands in the previous
+                                    ' month, so DaysBack is that month's length. In March it is 28
+                                    ' or 29.
+                                    LastDayOfPreviousMonth = DateAdd(DateInterval.Day, -7, filterEBD2)
+                                    DaysBack = DateTime.DaysInMonth(LastDayOfPreviousMonth.Year, LastDayOfPreviousMonth.Month)
+
+                                Case 90.0  ' 3 months -> last day of the quarter -> March 31, June 30, Sept 30, Dec 31
+                                    bSendReport = (forceSend <> 0) Or (((Now.Month = 7) Or (Now.Month = 4) Or (Now.Month = 7) Or (Now.Month = 10)) And (Date.Compare(lastSendDate.Date, Now.Date) < 0))
+
+                                    ' The span is the length of the current month, for example 30
+                                    ' in April.
+                                    DaysBack = DateTime.DaysInMonth(Now.Year, Now.Month)
+
+                            End Select
+
+                            If (bSendReport) Then
+                                Dim emailAddress As String
+                                Dim bEmailAddressIsBlank As Boolean
+
+                                bEmailAddressIsBlank = IsDBNull(dbReader.GetValue(5))
+                                ' In archive-only mode a missing address is not an error and the
+                                ' report is still produced.
+                                If (bArchiveOnly_noEmails = False) And bEmailAddressIsBlank Then
+                                    File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": error******** email requested but Weblink user has no email address configured" & vbCrLf)
+
+                                End If
+
+                                emailAddress = ""
+                                If Not bEmailAddressIsBlank Then
+                                    emailAddress = CStr(dbReader.GetValue(5))
+                                End If
+
+                                ' Mailing needs every SMTP setting filled in and a port from 0 to
+                                ' 65532. Archive-only mode skips all of these checks.
+                                If (bArchiveOnly_noEmails = True) Or Not (bEmailAddressIsBlank Or senderPassword = "" Or senderEmail = "" Or smtpServer = "" Or
+                                                                            portNumber < 0 Or portNumber > 65532 Or returnemail = "") Then
+
+                                    If (DEBUG_MODE_KEY_MILESTONES = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": just inside if with dbreader of iuseremail" & vbCrLf)
+
+                                    If (DEBUG_MODE_LINE_DETAIL = True) Then
+                                        If (bArchiveOnly_noEmails = True) Then
+                                            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Creating report " & dbReader.GetValue(1) & vbCrLf)
+                                        Else
+                                            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Sending " & dbReader.GetValue(1) & " on port #" & portNumber & " on " & smtpServer & vbCrLf)
+                                        End If
+                                    End If
+                                    If (DEBUG_MODE_LINE_DETAIL = True) And (bArchiveOnly_noEmails = False) Then
+                                        File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": senderEmail  = " & senderEmail & vbCrLf)
+                                    End If
+
+                                    ' An empty return means success. The argument before the user
+                                    ' ID is True when the report should be e-mailed rather than
+                                    ' only archived.
+                                    errorOutputReturnFromReport = sendReport(CStr(dbReader.GetValue(0)), CStr(dbReader.GetValue(1)), emailAddress, DaysBack, doSSL, returnemail, smtpServer, portNumber, senderEmail, senderPassword, CDbl(frequency), bUseDefaultSpan, Not bArchiveOnly_noEmails, CStr(dbReader.GetValue(4)), weblinkPortNumber)
+                                    personalEmail = False
+
+                                    ' Only a successful run records the send time against
+                                    ' SUBINDEX; other outcomes leave it untouched here.
+                                    If (errorOutputReturnFromReport = "") Then
+                                        'successful delivery, as per the chedule
+                                        UpdateSubscriptionTimestamp(CInt(dbReader.GetValue(3)))
+                                    Else
+                                        ' Error text containing "does not exist" goes to
+                                        ' setMissing instead of the log.
+                                        If (errorOutputReturnFromReport.ToLower.IndexOf("does not exist") > 0) Then
+                                            setMissing(CInt(dbReader.GetValue(3)))
+                                        Else
+
+                                            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": " & errorOutputReturnFromReport & Environment.NewLine)
+                                        End If
+                                    End If
+
+
+                                Else
+                                    Dim errString As String
+
+                                    errString = ""
+                                    If (senderPassword = "") Then errString = ", blank password "
+
+                                End If
+
+                            End If
+                        End If
+skipSend:
+                    End While
+
+                    ' The reader is closed before the connection it reads from.
+                    dbReader.Close()
+                    oCmd.Dispose()
+
+                    mainDBconnection.Close()
+                Else
+                    File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Could not open database" & vbCrLf)
+                End If
+            Else
+                File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": too early" & Environment.NewLine)
+            End If
+            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ":" & Environment.NewLine)
+
+        Catch ex As Exception
+            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Error in TimerFireEvent" & Environment.NewLine)
+            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": " & ex.ToString() & Environment.NewLine)
+
+        Finally
+            skipProcessing = False
+            oTimer.Change(TIMER_INTERVAL, TIMER_INTERVAL)
+            If (DEBUG_MODE_TIMER_FIRE = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": EXIT " & Environment.NewLine)
+        End Try
+
+    End Sub
+    ''' <summary>
+    ''' Returns a Boolean held in an Object. It scans every Win32_Service entry through late binding
+    ''' and does not stop at the first match.
+    ''' </summary>
+    Function isServiceInstalled(ByVal svcName) As Object
+        Dim objWMIService As Object
+        Dim colItems As Object
+        Dim objItem As Object
+        Dim strComputer As String
+        Dim matchFound As Object
+
+        strComputer = "."
+
+        objWMIService = GetObject("winmgmts:\\" & strComputer & "\root\CIMV2")
+        matchFound = False
+
+        colItems = objWMIService.ExecQuery("SELECT * from Win32_Service")
+
+        For Each objItem In colItems
+            If objItem.Name = svcName Then
+                matchFound = True
+            End If
+        Next objItem
+
+        Return matchFound
+    End Function
+End Class
