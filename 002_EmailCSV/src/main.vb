@@ -29,7 +29,7 @@ Public Class main
 
     Private Shared evlMain As EventLog
     Private Shared tDelegate As TimerCallback
-    Private Shared oTimer As Timer
+    Private Shared oTimer As System.Threading.Timer
 
     'Required by the Component Designer
     Private components As System.ComponentModel.IContainer
@@ -79,6 +79,57 @@ Public Class main
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         components = New System.ComponentModel.Container()
         Me.ServiceName = "Service1"
+        Me.CanPauseAndContinue = True
+    End Sub
+
+    ''' <summary>
+    ''' Reads the settings row, prepares the log folder and arms the timer.
+    ''' </summary>
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        LogFilePath = ASI_FOLDER & "EmailCSV\Logs\"
+        LogsFolder = New DirectoryInfo(LogFilePath)
+        If Not LogsFolder.Exists Then LogsFolder.Create()
+        LogFileName = LogFilePath & "EmailCSVsvc" & Format(Now, "_MM_dd_yyyy") & ".log"
+        ' WebLink's END= values are seconds from this date.
+        REFERENCE_START_DATE = New Date(1970, 1, 1)
+
+        Try
+            If (openDB(mainDBconnection)) Then
+                Dim oCmd As New FbCommand("SELECT FIRST 1 * FROM CSV_SETTINGS", mainDBconnection)
+                Dim dbReader As FbDataReader = oCmd.ExecuteReader()
+                If dbReader.Read() Then
+                    ' A NULL delivery time leaves year 1, which the handler reads as none set.
+                    sendDeliveryTime = If(IsDBNull(dbReader("DELIVERY_TIME")), Nothing, CDate(dbReader("DELIVERY_TIME")))
+                    senderEmail = dbReader("SENDER_EMAIL").ToString()
+                    senderPassword = dbReader("SENDER_PASSWORD").ToString()
+                    returnemail = dbReader("RETURN_EMAIL").ToString()
+                    smtpServer = dbReader("SMTP_SERVER").ToString()
+                    portNumber = CInt(dbReader("SMTP_PORT"))
+                    doSSL = CBool(dbReader("DO_SSL"))
+                    weblinkPortNumber = CInt(dbReader("WEBLINK_PORT"))
+                    autoStartWeblink = CBool(dbReader("AUTOSTART_WEBLINK"))
+                    bArchiveOnly_noEmails = CBool(dbReader("ARCHIVE_ONLY"))
+                    DEBUG_MODE_KEY_MILESTONES = CBool(dbReader("DEBUG_KEY_MILESTONES"))
+                    DEBUG_MODE_LINE_DETAIL = CBool(dbReader("DEBUG_LINE_DETAIL"))
+                    DEBUG_MODE_TIMER_FIRE = CBool(dbReader("DEBUG_TIMER_FIRE"))
+                    DEBUG_MODE_DB = CBool(dbReader("DEBUG_DB"))
+                End If
+                dbReader.Close()
+                oCmd.Dispose()
+                mainDBconnection.Close()
+            End If
+        Catch ex As Exception
+            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Could not read settings: " & ex.Message & Environment.NewLine)
+        End Try
+
+        Try
+            Diagnostics.EventLog.WriteEntry(SERVICE_SOURCE, "WebLink Automated Reports Scheduler started")
+        Catch ex As Exception
+            ' Don't throw new exceptions.
+        End Try
+
+        tDelegate = New TimerCallback(AddressOf TimerEventProcessor)
+        oTimer = New System.Threading.Timer(tDelegate, Nothing, TIMER_INTERVAL, TIMER_INTERVAL)
     End Sub
 
     Protected Overrides Sub OnPause()
@@ -503,4 +554,50 @@ skipSend:
 
         Return matchFound
     End Function
+
+    ''' <summary>
+    ''' Opens the WebLink database, the one the setup program opens, into the given connection.
+    ''' A failure is logged; a service has no desktop to show it on.
+    ''' </summary>
+    Private Shared Function openDB(ByRef connection As FbConnection) As Boolean
+        Try
+            Dim builder As New FbConnectionStringBuilder()
+            builder.DataSource = "localhost"
+            builder.Database = ASI_FOLDER & "WebLink\System.3\_WEBLINK.FDB"
+            builder.UserID = "SYSDBA"
+            builder.Password = "masterkey"
+            builder.Dialect = 3
+            connection = New FbConnection(builder.ToString())
+            connection.Open()
+            Return connection.State = ConnectionState.Open
+        Catch ex As Exception
+            File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": openDB: " & ex.Message & Environment.NewLine)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Stamps the subscription just sent, and clears FORCE_SEND so a forced row goes once.
+    ''' </summary>
+    Private Shared Sub UpdateSubscriptionTimestamp(ByVal subIndex As Integer)
+        updateSubscription("UPDATE CSV_SUBSCRIPTIONS SET LASTSEND = CURRENT_TIMESTAMP, FORCE_SEND = 0 WHERE SUBINDEX = @subIndex", subIndex)
+    End Sub
+
+    ''' <summary>
+    ''' Marks the subscription whose report file does not exist, and clears FORCE_SEND.
+    ''' </summary>
+    Private Shared Sub setMissing(ByVal subIndex As Integer)
+        updateSubscription("UPDATE CSV_SUBSCRIPTIONS SET MISSING = 1, FORCE_SEND = 0 WHERE SUBINDEX = @subIndex", subIndex)
+    End Sub
+
+    Private Shared Sub updateSubscription(ByVal sSQL As String, ByVal subIndex As Integer)
+        Dim connection As FbConnection = Nothing
+        If (openDB(connection)) Then
+            Using oCmd As New FbCommand(sSQL, connection)
+                oCmd.Parameters.AddWithValue("@subIndex", subIndex)
+                oCmd.ExecuteNonQuery()
+            End Using
+            connection.Close()
+        End If
+    End Sub
 End Class
