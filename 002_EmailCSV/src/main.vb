@@ -425,7 +425,7 @@ Public Class main
                                     DaysBack = DateTime.DaysInMonth(LastDayOfPreviousMonth.Year, LastDayOfPreviousMonth.Month)
 
                                 Case 90.0  ' 3 months -> last day of the quarter -> March 31, June 30, Sept 30, Dec 31
-                                    bSendReport = (forceSend <> 0) Or (((Now.Month = 7) Or (Now.Month = 4) Or (Now.Month = 7) Or (Now.Month = 10)) And (Date.Compare(lastSendDate.Date, Now.Date) < 0))
+                                    bSendReport = (forceSend <> 0) Or (((Now.Month = 1) Or (Now.Month = 4) Or (Now.Month = 7) Or (Now.Month = 10)) And (Date.Compare(lastSendDate.Date, Now.Date) < 0))
 
                                     ' The span is the length of the current month, for example 30
                                     ' in April.
