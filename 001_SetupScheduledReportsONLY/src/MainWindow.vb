@@ -161,8 +161,9 @@ Public Class MainWindow
             SetRecoveryOptions(SERVICE_NAME)
             SetInteractiveOption(SERVICE_NAME)
 
-            btnOptionsFile.Enabled = False
-            lblOptionsFile.Text = "OK"
+            btnStartSvc.Enabled = False
+            lblStartSvc.Text = "OK"
+            picStartSvc.Image = My.Resources.green_ok
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -314,6 +315,7 @@ Public Class MainWindow
 
             If (File.Exists(ZALDETIA_FOLDER & "EmailCSV.exe")) Then
                 Try
+                    SvcStarted = isServiceInstalled(SERVICE_NAME)
                 Catch ex As Exception
                 End Try
 
@@ -487,6 +489,10 @@ Public Class MainWindow
                 If Not (File.Exists(ZALDETIA_FOLDER & "WebLink_3.1.1.3.txt")) Then
                     File.Create(ZALDETIA_FOLDER & "WebLink_3.1.1.3.txt")
                 End If
+            End If
+
+            If btnStartSvc.Enabled Then
+                InstallService()
             End If
 
             If FullyCompleted Then
