@@ -1,6 +1,6 @@
 #!/bin/sh
 # Stand-in for the add-in's InstallSVC.bat, which on Windows registers and starts svc_EmailCSV.
-# The setup program starts it in the run folder's C:/DorroTo/ folder; it starts the service
+# The setup program starts it in the run folder's C:/DorroTo\ folder; it starts the service
 # under mono-service with its lock file named svc_EmailCSV in the services folder that the WMI
 # stand-in (GetObject.vb) reads, and waits until the service runs, as net start does.
 cd ../..

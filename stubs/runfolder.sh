@@ -34,7 +34,10 @@ mkdir -p C:/DorroTo/Firebird_2_0/bin 'C:\DorroTo/Firebird_2_0/bin' '""C:/DorroTo
 ln -sf "$stubs/isql.exe" 'C:\DorroTo\Firebird_2_0\bin\isql.exe'
 ln -sf "$stubs/isql.exe" '""C:/DorroTo/Firebird_2_0/bin/isql.exe""'
 cp "$repo"/001_SetupScheduledReportsONLY/src/*_ZALDETIA.sql C:/DorroTo/Firebird_2_0/bin/
+# InstallSVC.bat is started in C:\DorroTo\, which Mono makes C:/DorroTo\ here (only its
+# first backslash turns into a slash).
 ln -sf "$stubs/InstallSVC.bat" '""C:/DorroTo/InstallSVC.bat""'
+mkdir -p 'C:/DorroTo\'
 # The service's auto-start, Process.Start("C:\DorroTo\WebLink.exe"), has Mono drop the drive
 # letter and start /DorroTo/WebLink.exe, in the working directory; and the service finds WebLink
 # by process name, which Mono takes from the running binary's file name. So /DorroTo is this

@@ -37,6 +37,11 @@ Module Common
         Return folder
     End Function
 
+    Sub DeleteRunFolder(ByVal folder As String)
+        Directory.SetCurrentDirectory(RepoRoot)
+        Directory.Delete(folder, True)
+    End Sub
+
     Function StartCommand(ByVal fileName As String, ByVal arguments As String, ByVal folder As String) As Process
         Dim info As New ProcessStartInfo(fileName, arguments)
         info.UseShellExecute = False
@@ -101,7 +106,10 @@ Module Common
     Sub StopService()
         If File.Exists(SERVICE_LOCK) Then
             Try
-                Process.GetProcessById(CInt(File.ReadAllText(SERVICE_LOCK).Trim())).Kill()
+                Using service As Process = Process.GetProcessById(CInt(File.ReadAllText(SERVICE_LOCK).Trim()))
+                    service.Kill()
+                    service.WaitForExit()
+                End Using
             Catch ex As ArgumentException
             End Try
             File.Delete(SERVICE_LOCK)

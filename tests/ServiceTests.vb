@@ -34,6 +34,7 @@ Public Class ServiceRun
     Public Sub Dispose() Implements IDisposable.Dispose
         smtp.Kill()
         StopWebLink()
+        DeleteRunFolder(Folder)
     End Sub
 End Class
 
