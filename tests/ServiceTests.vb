@@ -114,9 +114,10 @@ Public Class ServiceTests
 
         Tick()
 
-        Dim sent As String = String.Join("", Mails().Select(Function(mail) File.ReadAllText(mail)))
-        Assert.Equal(3, Mails().Length)
-        Assert.Equal(3, Mails().Count(Function(mail) File.ReadAllText(mail).Contains("To: ann@example.com")))
+        Dim messages As String() = Mails().Select(Function(mail) File.ReadAllText(mail)).ToArray()
+        Dim sent As String = String.Join("", messages)
+        Assert.Equal(3, messages.Length)
+        Assert.Equal(3, messages.Count(Function(message) message.Contains("To: ann@example.com")))
         For Each csv As String In {"Daily", "Sub\Weekly_Scheduled_Report", "Monthly_Scheduled_Report"}
             ' The attachment is named after the whole CSV path, its backslashes escaped.
             Assert.Contains(("filename=""" & REPORTS & csv & csvDate & ".csv""").Replace("\", "\\"), sent)
