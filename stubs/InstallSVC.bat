@@ -4,6 +4,8 @@
 # under mono-service with its lock file named svc_EmailCSV in the services folder that the WMI
 # stand-in (GetObject.vb) reads, and waits until the service runs, as net start does.
 cd ../..
+# InstallUtil fails on a missing EmailCSV.exe, and nothing is started.
+[ -e 'C:\DorroTo\EmailCSV.exe' ] || exit 1
 mkdir -p /tmp/mono-services
 mono-service -l:/tmp/mono-services/svc_EmailCSV -d:"$PWD" 'C:\DorroTo\EmailCSV.exe'
 for i in $(seq 50); do [ -s /tmp/mono-services/svc_EmailCSV ] && exit 0; sleep 0.2; done
