@@ -1,4 +1,5 @@
 Imports System.Diagnostics
+Imports System.Text.RegularExpressions
 Imports EmailCSV
 
 ''' <summary>
@@ -60,9 +61,9 @@ Public Class ServiceTests
     End Sub
 
     Private Sub Subscribe(ByVal subIndex As Integer, ByVal location As String, ByVal report As String, ByVal freqIndex As Double,
-                          Optional ByVal forceSend As Integer = 0, Optional ByVal writeReport As Boolean = True)
-        Sql("INSERT INTO CSV_SUBSCRIPTIONS (SUBINDEX, USER_ID, LOCATION, FILENAME, FREQINDEX, FORCE_SEND) VALUES (@p0, 1, @p1, @p2, @p3, @p4)",
-            subIndex, location, report, freqIndex, forceSend)
+                          Optional ByVal forceSend As Integer = 0, Optional ByVal writeReport As Boolean = True, Optional ByVal lastSend As Date? = Nothing)
+        Sql("INSERT INTO CSV_SUBSCRIPTIONS (SUBINDEX, USER_ID, LOCATION, FILENAME, FREQINDEX, FORCE_SEND, LASTSEND) VALUES (@p0, 1, @p1, @p2, @p3, @p4, @p5)",
+            subIndex, location, report, freqIndex, forceSend, If(lastSend.HasValue, CObj(lastSend.Value), DBNull.Value))
         If writeReport Then File.WriteAllLines(REPORTS & If(location = "", "", location & "\") & report & ".rpt", {"END=86400", "LEN=3600", "Sales,12"})
     End Sub
 
@@ -85,6 +86,32 @@ Public Class ServiceTests
         CallService(service, "OnStop")
         Return File.ReadAllText(main.LogFileName).Substring(CInt(logged))
     End Function
+
+    ''' <summary>
+    ''' Runs the service under mono-service, and WebLink, with their clocks set to the given day at
+    ''' ten times the speed, until the service's first tick has ended.
+    ''' </summary>
+    Private Sub TickOn(ByVal day As Date)
+        Dim clock As String = "-f ""@" & Format(day, "yyyy-MM-dd HH:mm:ss") & " x10"" "
+        Dim log As String = "C:\DorroTo\EmailCSV\Logs\EmailCSVsvc" & Format(day, "_MM_dd_yyyy") & ".log"
+        StopWebLink()
+        StartCommand("faketime", clock & "C:/DorroTo/WebLink.exe", run.Folder)
+        WaitForPort(8080)
+        Directory.CreateDirectory(Path.GetDirectoryName(SERVICE_LOCK))
+        ' The service's Windows path is quoted: a backslash is an escape in this argument list.
+        StartCommand("faketime", clock & "mono-service --no-daemon -l:" & SERVICE_LOCK & " -d:" & run.Folder & " 'C:\DorroTo\EmailCSV.exe'", run.Folder)
+        Try
+            ' Ticks come every six seconds here, and the second starts once the first has ended.
+            For i As Integer = 1 To 300
+                If File.Exists(log) AndAlso Regex.Matches(File.ReadAllText(log), "Entering timer handler").Count >= 2 Then Return
+                Threading.Thread.Sleep(100)
+            Next
+            Throw New TimeoutException("no second tick in " & log)
+        Finally
+            StopService()
+            StopWebLink()
+        End Try
+    End Sub
 
     <Fact>
     Public Sub StartReadsSettingsRowArmsTimerAndFirstTickStartsWebLink()
@@ -113,6 +140,8 @@ Public Class ServiceTests
         Subscribe(3, "", "Monthly", 30.0, forceSend:=1)
 
         Tick()
+        ' Mailing let go of the attached CSV.
+        File.Open(REPORTS & "Daily" & csvDate & ".csv", FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
 
         Dim messages As String() = Mails().Select(Function(mail) File.ReadAllText(mail)).ToArray()
         Dim sent As String = String.Join("", messages)
@@ -139,6 +168,34 @@ Public Class ServiceTests
 
         Tick()
         Assert.Equal(3, Mails().Length)
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyQuarterlyAndHalfMonthlyReportsAreDueOnTheirDays()
+        ' Monday 5 January 2026: a quarter's first month, in the month's first half.
+        Subscribe(7, "", "Monthly", 30.0, lastSend:=#12/1/2025#)
+        Subscribe(8, "", "Quarterly", 90.0, lastSend:=#10/1/2025#)
+        Subscribe(9, "", "QuarterSent", 90.0, lastSend:=#1/2/2026#)
+        Subscribe(10, "", "HalfSent", 15.0, lastSend:=#1/2/2026#)
+
+        TickOn(#1/5/2026 10:00:00 AM#)
+
+        Assert.Equal(2, Mails().Length)
+        Assert.Equal(Today, CDate(Row("LASTSEND", 7)).Date)
+        Assert.Equal(Today, CDate(Row("LASTSEND", 8)).Date)
+        Assert.Equal(#1/2/2026#, CDate(Row("LASTSEND", 9)))
+        Assert.Equal(#1/2/2026#, CDate(Row("LASTSEND", 10)))
+    End Sub
+
+    <Fact>
+    Public Sub CarbonCopyAddressGetsTheMailToo()
+        main.LogFileName = "mail.log"
+        File.WriteAllText("cc.csv", "Sales,12")
+
+        Assert.Equal("", New mySendMail().SendMessage("Reports data", "CSV data", "reports@example.com", "ann@example.com", "bob@example.com",
+                                                      "cc.csv", False, "127.0.0.1", 2526, "reports@example.com", "secret"))
+
+        Assert.Contains("Cc: bob@example.com", File.ReadAllText(Mails().Single()))
     End Sub
 
     <Fact>

@@ -188,7 +188,7 @@ Module Reports
 			' set. Otherwise the original runs as is.
 			If dtflag = True And UseDefaultTimespan Then
 				If File.Exists(reportFilespecOriginal) = False Then
-					File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report (" & defaultAlarmTime & ") does not exist " & vbCrLf)
+					File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report (" & reportFilespecOriginal & ") does not exist " & vbCrLf)
 					msg = "Report (" & reportFilespecOriginal & ") does not exist"
 					Return msg
 				End If

@@ -44,6 +44,7 @@ Public Class main
     Private Shared DEBUG_MODE_DB As Boolean
 
     Private Shared skipProcessing As Boolean
+    Private Shared bPaused As Boolean
 
     Public Sub New()
         MyBase.New()
@@ -135,9 +136,10 @@ Public Class main
     Protected Overrides Sub OnPause()
         MyBase.OnPause()
         Try
+            bPaused = True
             Diagnostics.EventLog.WriteEntry(SERVICE_SOURCE, "WebLink Automated Reports Scheduler paused")
             ' Stopping the timer is what pauses the service; a run already in progress continues
-            ' until it ends.
+            ' until it ends, and does not re-arm the timer.
             oTimer.Change(Threading.Timeout.Infinite, Threading.Timeout.Infinite)
         Catch ex As Exception
             ' Don't throw new exceptions.
@@ -147,6 +149,7 @@ Public Class main
     Protected Overrides Sub OnContinue()
         MyBase.OnContinue()
         Try
+            bPaused = False
             Diagnostics.EventLog.WriteEntry(SERVICE_SOURCE, "WebLink Automated Reports Scheduler continuing")
             ' Re-arms with the same interval the handler uses after each run.
             oTimer.Change(TIMER_INTERVAL, TIMER_INTERVAL)
@@ -172,7 +175,8 @@ Public Class main
 
     ''' <summary>
     ''' Timer callback. It makes sure WebLink is running, then sends or archives each due
-    ''' subscription, and always re-arms the timer on the way out.
+    ''' subscription, and re-arms the timer on the way out unless another tick's run is still in
+    ''' progress or the service is paused.
     ''' </summary>
     Public Sub TimerEventProcessor(ByVal sender As Object)
 
@@ -192,6 +196,7 @@ Public Class main
         Dim DaysBack As Integer
 
         Dim bUseDefaultSpan As Boolean
+        Dim bThisTickRuns As Boolean = False
 
         Try
             '******************* stop the timer
@@ -202,8 +207,8 @@ Public Class main
             ' example "02:05:09p".
             If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": Entering timer handler" & Environment.NewLine)
 
-            ' Exit Sub inside Try still runs Finally, so the flag is cleared and the timer
-            ' re-armed on every path out of this handler.
+            ' Exit Sub inside Try still runs Finally, which clears the flag and re-arms the timer
+            ' only for the tick that set the flag; the run in progress re-arms it when it ends.
             If (skipProcessing = True) Then
                 Exit Sub
             End If
@@ -211,6 +216,7 @@ Public Class main
             ' Set before any slow work so a tick that overlaps this one returns at once instead of
             ' running a second pass.
             skipProcessing = True
+            bThisTickRuns = True
             bRestartWeblink = False
 
             '*************** determine if WebLink is running as a service.  If it is, try to start it.
@@ -296,10 +302,9 @@ Public Class main
                 End If
             End If
 
-            ' The filter is today's day number plus 0.9, so a subscription is picked once the day
-            ' reaches its FREQINDEX. On the 7th it is 7.9, which admits 1.0, 7.1 and 7.6 and holds
-            ' back 15.0 and above.
-            freqFilter = Now.Day + 0.9
+            ' The filter admits every FREQINDEX up to quarterly (90.0); the Select Case below decides
+            ' from today's date which of them are due.
+            freqFilter = 90.9
 
             If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": freqFilter = " & freqFilter & ", stimefilter = " & stimeFilter & Environment.NewLine)
 
@@ -399,14 +404,14 @@ Public Class main
                                             bSendReport = True
                                             DaysBack = daysInMonth - day16
                                         Else
-                                            ' On days 2 to 15 the reference date is the 16th of
-                                            ' this month; from the 17th on it stays the 1st.
+                                            ' On days 2 to 15 the reference date is the 1st of
+                                            ' this month; from the 17th on it is the 16th.
                                             Dim day16OfthisMonth As Date = New Date(Now.Year, Now.Month, 1)
-                                            If (day16 >= Now.Day) Then
+                                            If (day16 < Now.Day) Then
                                                 day16OfthisMonth = New Date(Now.Year, Now.Month, day16)
                                             End If
                                             If (forceSend <> 0) Or (Date.Compare(lastSendDate.Date, day16OfthisMonth.Date) < 0) Then
-                                                'CANDIDATE: last send date is before the 16 of this month
+                                                'CANDIDATE: last send date is before the reference date
                                                 bSendReport = True
                                                 DaysBack = 16
                                             End If
@@ -425,7 +430,9 @@ Public Class main
                                     DaysBack = DateTime.DaysInMonth(LastDayOfPreviousMonth.Year, LastDayOfPreviousMonth.Month)
 
                                 Case 90.0  ' 3 months -> last day of the quarter -> March 31, June 30, Sept 30, Dec 31
-                                    bSendReport = (forceSend <> 0) Or (((Now.Month = 1) Or (Now.Month = 4) Or (Now.Month = 7) Or (Now.Month = 10)) And (Date.Compare(lastSendDate.Date, Now.Date) < 0))
+                                    ' Due in a quarter's first month, once: the last send is before
+                                    ' the 1st of this month.
+                                    bSendReport = (forceSend <> 0) Or (((Now.Month = 1) Or (Now.Month = 4) Or (Now.Month = 7) Or (Now.Month = 10)) And (Date.Compare(lastSendDate.Date, New Date(Now.Year, Now.Month, 1)) < 0))
 
                                     ' The span is the length of the current month, for example 30
                                     ' in April.
@@ -482,7 +489,7 @@ Public Class main
                                     Else
                                         ' Error text containing "does not exist" goes to
                                         ' setMissing instead of the log.
-                                        If (errorOutputReturnFromReport.ToLower.IndexOf("does not exist") > 0) Then
+                                        If (errorOutputReturnFromReport.ToLower.IndexOf("does not exist") > -1) Then
                                             setMissing(CInt(dbReader.GetValue(3)))
                                         Else
 
@@ -497,6 +504,7 @@ Public Class main
                                     errString = ""
                                     If (senderPassword = "") Then errString = ", blank password "
 
+                                    File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": error******** email settings are incomplete" & errString & ", " & dbReader.GetValue(1) & " not sent" & vbCrLf)
                                 End If
 
                             End If
@@ -522,8 +530,12 @@ skipSend:
             File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": " & ex.ToString() & Environment.NewLine)
 
         Finally
-            skipProcessing = False
-            oTimer.Change(TIMER_INTERVAL, TIMER_INTERVAL)
+            If (bThisTickRuns) Then
+                ' Closing the connection also ends the reader and command that an error left open.
+                If Not (mainDBconnection Is Nothing) Then mainDBconnection.Close()
+                skipProcessing = False
+                If Not (bPaused) Then oTimer.Change(TIMER_INTERVAL, TIMER_INTERVAL)
+            End If
             If (DEBUG_MODE_TIMER_FIRE = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": EXIT " & Environment.NewLine)
         End Try
 

@@ -26,6 +26,8 @@ Public Class mySendMail
     ByVal senderPassword As String) As String
 
         Dim msg As String = ""
+        Dim smtp As SmtpClient = Nothing
+        Dim attach As Attachment = Nothing
         Try
             ' "hh:mm:sst" is a 12-hour clock with a one-letter AM/PM marker. For example,
             ' 2:05:09 PM is logged as "02:05:09p".
@@ -33,9 +35,10 @@ Public Class mySendMail
 
             ' create a new mail message
             message = New MailMessage(fromAddress, toAddress, subject, messageBody)
+            If (ccAddress <> "") Then message.CC.Add(ccAddress)
 
             ' create an instance of the SmtpClient class for specifying the SMTP server
-            Dim smtp As SmtpClient = New SmtpClient(smtpServer, portNumber)
+            smtp = New SmtpClient(smtpServer, portNumber)
 
             smtp.DeliveryMethod = Net.Mail.SmtpDeliveryMethod.Network
 
@@ -47,8 +50,6 @@ Public Class mySendMail
             ' before the explicit credentials are assigned. Otherwise the login would be lost.
             smtp.UseDefaultCredentials = False
             smtp.Credentials = objCredential
-
-            Dim attach As Attachment
 
             ' A missing or locked file throws here and is returned as the error text.
             attach = New Attachment(attachfilepath)
@@ -66,6 +67,11 @@ Public Class mySendMail
         Catch ex As Exception
             msg = ex.Message & vbCrLf & ex.StackTrace
         Finally
+            ' Not every runtime's MailMessage.Dispose closes the attached file, so the attachment is
+            ' disposed too.
+            If Not (attach Is Nothing) Then attach.Dispose()
+            If Not (message Is Nothing) Then message.Dispose()
+            If Not (smtp Is Nothing) Then smtp.Dispose()
         End Try
         Return msg
     End Function
