@@ -96,6 +96,7 @@ Public Class SetupTests
         Using window As MainWindow = OpenSetup()
             Assert.Equal("Reports disabled", Shown(window, "lblOptionsFile"))
             Assert.True(Required(window, "btnOptionsFile"))
+            Assert.True(Required(window, "StartInstall"))
         End Using
     End Sub
 
@@ -118,6 +119,20 @@ Public Class SetupTests
             Assert.False(File.Exists(SERVICE_LOCK))
             Assert.True(Required(window, "btnStartSvc"))
             Assert.Equal("Not started", Shown(window, "lblStartSvc"))
+            Assert.True(Required(window, "StartInstall"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TableScriptThatFailsLeavesTheDatabaseStepRequired()
+        File.Delete("C:/DorroTo/Firebird_2_0/bin/CreateDBEntities_ZALDETIA.sql")
+
+        Using window As MainWindow = OpenSetup()
+            Assert.Contains("could not be installed", messages.Single())
+            Assert.False(TableExists("CSV_SUBSCRIPTIONS"))
+            Assert.Equal("Required", Shown(window, "lblDB"))
+            Assert.True(Required(window, "btnDB"))
+            Assert.True(Required(window, "StartInstall"))
         End Using
     End Sub
 

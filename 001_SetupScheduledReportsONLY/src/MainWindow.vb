@@ -99,8 +99,11 @@ Public Class MainWindow
 
             Dim proc As Process = Process.Start(procMain)
             ' This waits for isql to exit, so that insertSettingsRow, called next, runs against
-            ' finished tables.
+            ' finished tables. A failed script leaves btnDB enabled, the step still required.
             proc.WaitForExit()
+            If proc.ExitCode <> 0 Then
+                Throw New InvalidOperationException("Database components for add-in could not be installed (isql exit code " & proc.ExitCode & ")")
+            End If
 
             btnDB.Enabled = False
             lblStatus.Text = "Database components for add-in were succesfully installed"
@@ -134,6 +137,9 @@ Public Class MainWindow
 
             Dim proc As Process = Process.Start(procMain)
             proc.WaitForExit()
+            If proc.ExitCode <> 0 Then
+                Throw New InvalidOperationException("The add-in's settings row could not be added (isql exit code " & proc.ExitCode & ")")
+            End If
 
             btnDB.Enabled = False
             lblStatus.Text = "Database components for add-in were succesfully installed"
@@ -424,9 +430,10 @@ Public Class MainWindow
         Try
             Cursor = Cursors.WaitCursor
 
-            ' This step checks only the folder chosen at load, not the two Program Files
-            ' fallbacks.
-            If Not (File.Exists(ZALDETIA_FOLDER & "Firebird_2_0\bin\isql.exe")) Then
+            ' isql is looked for in the same three locations as at load.
+            If Not (File.Exists(ZALDETIA_FOLDER & "Firebird_2_0\bin\isql.exe") _
+                Or File.Exists(PROGRAM_FILES_PATH_NOx86 & "DorroTo\Firebird_2_0\bin\isql.exe") _
+                Or File.Exists(PROGRAM_FILES_PATH_x86 & "DorroTo\Firebird_2_0\bin\isql.exe")) Then
                 MsgBox("The Firebird interactive SQL interface (ISQL) is required to run this program. " & _
                     "Required executable """ & ZALDETIA_FOLDER & "Firebird_2_0\bin\isql.exe"" was not found. ")
                 Exit Sub
@@ -434,13 +441,18 @@ Public Class MainWindow
 
             ' The Enabled state of btnDB acts as the flag that says the tables are missing. Load
             ' sets it from the CSV_SUBSCRIPTIONS check. The settings script runs in both branches,
-            ' so it runs on every install pass.
+            ' so it runs on every install pass, but not after the table script failed.
             If btnDB.Enabled Then
                 setupDBEntities()
-                insertSettingsRow()
-                btnDB.Enabled = False
-                lblDB.Text = "Done"
-                picDB.Image = My.Resources.green_ok
+                If btnDB.Enabled Then
+                    FullyCompleted = False
+                    ReadyForInstalNow = False
+                Else
+                    insertSettingsRow()
+                    btnDB.Enabled = False
+                    lblDB.Text = "Done"
+                    picDB.Image = My.Resources.green_ok
+                End If
             Else
                 insertSettingsRow()
             End If
@@ -471,6 +483,8 @@ Public Class MainWindow
                 btnOptionsFile.Enabled = True
                 lblOptionsFile.Text = "Reports disabled"
                 picOptionsFile.Image = My.Resources.red_x
+                FullyCompleted = False
+                ReadyForInstalNow = False
             End If
 
             If btnWL.Enabled Then
@@ -487,12 +501,17 @@ Public Class MainWindow
                 lblWL.Text = "ver 3.1.1.3 OK"
                 picWL.Image = My.Resources.green_ok
                 If Not (File.Exists(ZALDETIA_FOLDER & "WebLink_3.1.1.3.txt")) Then
-                    File.Create(ZALDETIA_FOLDER & "WebLink_3.1.1.3.txt")
+                    File.Create(ZALDETIA_FOLDER & "WebLink_3.1.1.3.txt").Dispose()
                 End If
             End If
 
             If btnStartSvc.Enabled Then
                 InstallService()
+                ' InstallService leaves btnStartSvc enabled when the service did not start.
+                If btnStartSvc.Enabled Then
+                    FullyCompleted = False
+                    ReadyForInstalNow = False
+                End If
             End If
 
             If FullyCompleted Then
@@ -585,6 +604,8 @@ Public Class MainWindow
             Loop Until readerFile.EndOfStream
         Catch e As Exception
             MsgBox("Error - " & e.Message & e.StackTrace())
+        Finally
+            If Not readerFile Is Nothing Then readerFile.Close()
         End Try
 
         ReportsOptionSet = tempBool
