@@ -52,16 +52,16 @@ Module Reports
 
         ' A bare "LEN=" or "END=" means no new value was computed, so the read loop keeps the line
         ' from the report file.
-        Dim sparam1 As String = "LEN="
-        Dim sparam2 As String = "END="
-        Dim sparam3 As String = "DIV="
+        Dim lenLine As String = "LEN="
+        Dim endLine As String = "END="
+        Dim divLine As String = "DIV="
         Dim dt As Date = Now
-        Dim dtflag As Boolean = False
-        Dim shellar As Integer
+        Dim rewriteTimes As Boolean = False
+        Dim lengthInMonths As Integer
 
         Dim sr As StreamReader = Nothing
         Dim sw As StreamWriter = Nothing
-        Dim shellexec As String = ""
+        Dim otherLines As String = ""
 
         If reportpath <> "" Then
             reportpath &= "\"
@@ -86,7 +86,7 @@ Module Reports
 					''' weekly
 					reportFrequency = "(weekly)"
 					''' 604,800 seconds in a week  (7 days times 24 hours times 60 minutes times 60 seconds)
-					sparam1 = "LEN=" & ONE_WEEK
+					lenLine = "LEN=" & ONE_WEEK
 					Dim dow As DayOfWeek = DayOfWeek.Monday
 					If frequency = 7.6 Then
 						dow = DayOfWeek.Saturday
@@ -105,9 +105,9 @@ Module Reports
 					' END is the seconds from REFERENCE_START_DATE to 08:00 on that day. On a
 					' Wednesday, the Monday variant ends on Monday at 08:00 and starts 604800
 					' seconds earlier.
-					sparam2 = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE, New DateTime(dt.Year, dt.Month, dt.Day, 8, 0, 0))
+					endLine = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE, New DateTime(dt.Year, dt.Month, dt.Day, 8, 0, 0))
 					''' this flag dictates whether the report file is rewritten with the new times
-					dtflag = True
+					rewriteTimes = True
 				Case 15
 					''' reporting period changes on the 1st and the 15th of each month
 					reportFrequency = "(bi-weekly)"
@@ -117,76 +117,76 @@ Module Reports
 					iDaysNow = 31
 					Dim iCutOffDay As Integer = iDaysNow / 2 + 1
 					' The length is always 16 days, whichever half of the month is reported.
-					sparam1 = "LEN=" & DAYS16
+					lenLine = "LEN=" & DAYS16
 
 					' On the 1st the period ends at 08:00 that day. On any other day it ends at
 					' 08:00 on the 15th of the current month.
 					If (Date.Now().Day = 1) Then
 						''' the period ends on the 1st of this month
 
-						sparam2 = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE,
+						endLine = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE,
 													New DateTime(Now().Year, Date.Now().Month, Date.Now().Day, 8, 0, 0))
 					Else
 						''' the period ends on the 15th of this month
-						sparam2 = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE,
+						endLine = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE,
 							New DateTime(Now().Year, Date.Now().Month, 15, 8, 0, 0))
 
 					End If
 					''' this flag dictates whether the report file is rewritten with the new times
-					dtflag = True
+					rewriteTimes = True
 
 				Case 30
 					reportFrequency = "(monthly)"
 					''' monthly
 					''' the period ends on the first of this month
 
-					Dim dum01 As Date = New DateTime(Now().Year, Date.Now().Month, 1, 8, 0, 0)
+					Dim firstOfThisMonthAt8 As Date = New DateTime(Now().Year, Date.Now().Month, 1, 8, 0, 0)
 
 					' The period ends at 08:00 on the 1st of this month.
-					sparam2 = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE, dum01)
+					endLine = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE, firstOfThisMonthAt8)
 
 					''' subtract 7 days from the first of this month to land in the PREVIOUS month
-					Dim firstofpreviousmonth As Date = New DateTime(Now().Year, Date.Now().Month, 1)
+					Dim dayInPreviousMonth As Date = New DateTime(Now().Year, Date.Now().Month, 1)
 					' Seven days before the 1st always falls in the previous month, including
 					' December of the prior year. A 30-day month gives 30 × 86400 + 7200 =
 					' 2599200.
-					firstofpreviousmonth = DateAdd(DateInterval.Day, -7, firstofpreviousmonth)
+					dayInPreviousMonth = DateAdd(DateInterval.Day, -7, dayInPreviousMonth)
 
 					''' the length of the previous month plus 2 hours
-					sparam1 = "LEN=" & (DateTime.DaysInMonth(firstofpreviousmonth.Year, firstofpreviousmonth.Month) * ONE_DAY + 7200)
+					lenLine = "LEN=" & (DateTime.DaysInMonth(dayInPreviousMonth.Year, dayInPreviousMonth.Month) * ONE_DAY + 7200)
 
 					''' this flag dictates whether the report file is rewritten with the new times
-					dtflag = True
+					rewriteTimes = True
 				' LEN is fixed at 8467200 + 7200 = 8474400 seconds, whatever the month lengths
 				' are.
 				Case 90
 					''' quarterly
 					reportFrequency = "(quarterly)"
 					''' the period ends on the first of this month
-					Dim dum99 As Date
-					Dim dum01 As Date = New DateTime(Now().Year, Date.Now().Month, 1, 8, 0, 0)
+					Dim fourMonthsEarlier As Date
+					Dim firstOfThisMonthAt8 As Date = New DateTime(Now().Year, Date.Now().Month, 1, 8, 0, 0)
 
-					sparam2 = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE, dum01)
+					endLine = "END=" & DateDiff(DateInterval.Second, REFERENCE_START_DATE, firstOfThisMonthAt8)
 
-					''' subtract 4 months from dum01
-					dum99 = DateAdd(DateInterval.Month, -4, dum01)
+					''' subtract 4 months from firstOfThisMonthAt8
+					fourMonthsEarlier = DateAdd(DateInterval.Month, -4, firstOfThisMonthAt8)
 
 					''' add days until the new date is the first of the month
-					Do Until dum99.Day = 1
-						dum99 = DateAdd(DateInterval.Day, 1, dum99)
+					Do Until fourMonthsEarlier.Day = 1
+						fourMonthsEarlier = DateAdd(DateInterval.Day, 1, fourMonthsEarlier)
 					Loop
 					''' 98 days (3 months = about 90 days) plus 2 hours (7200)
-					sparam1 = "LEN=" & (DAYS98 + 7200)
+					lenLine = "LEN=" & (DAYS98 + 7200)
 					''' this flag dictates whether the report file is rewritten with the new times
-					dtflag = True
+					rewriteTimes = True
 			End Select
 
-			Dim defaultAlarmTime As String = ""
-			Dim shellstring As String = ""
+			Dim quotedReportToRun As String = ""
+			Dim reportToRun As String = ""
 
 			' The file is rewritten only for a recognised frequency when UseDefaultTimespan is
 			' set. Otherwise the original runs as is.
-			If dtflag = True And UseDefaultTimespan Then
+			If rewriteTimes = True And UseDefaultTimespan Then
 				If File.Exists(reportFilespecOriginal) = False Then
 					File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report (" & reportFilespecOriginal & ") does not exist " & vbCrLf)
 					msg = "Report (" & reportFilespecOriginal & ") does not exist"
@@ -206,28 +206,28 @@ Module Reports
 						If (configtext.Trim.ToUpper.IndexOf("LEN=") = 0) Then
 
 							If IsNumeric(configtext.Trim.Substring(4)) Then
-								Dim tempLong As Long = (configtext.Trim.Substring(4))
-								If (Not (tempLong Mod WL_MONTH)) <> 0 Then
+								Dim lengthInSeconds As Long = (configtext.Trim.Substring(4))
+								If (Not (lengthInSeconds Mod WL_MONTH)) <> 0 Then
 									''' convert seconds to WL_MONTHs
-									shellar = tempLong / WL_MONTH
+									lengthInMonths = lengthInSeconds / WL_MONTH
 								End If
 							End If
 							' A computed value takes precedence. The file's own line is used only
 							' when nothing was computed, as for daily reports, and then only the
 							' first matching line.
-							If sparam1 = "LEN=" Then
-								sparam1 = configtext
+							If lenLine = "LEN=" Then
+								lenLine = configtext
 							End If
 
 						ElseIf (configtext.Trim.ToUpper.IndexOf("END=") = 0) Then
 
-							If sparam2 = "END=" Then
-								sparam2 = configtext
+							If endLine = "END=" Then
+								endLine = configtext
 							End If
 
 						Else
 							' All other lines are kept in their original order.
-							shellexec &= configtext & vbCrLf
+							otherLines &= configtext & vbCrLf
 						End If
 					End If
 				Loop
@@ -237,30 +237,30 @@ Module Reports
 				sw = New StreamWriter(reportFilespecNew)
 				' The new file starts with END, then LEN, then the remaining lines. A key absent
 				' from both sources is written bare.
-				sw.WriteLine(sparam2)
-				sw.WriteLine(sparam1)
-				sw.WriteLine(shellexec)
+				sw.WriteLine(endLine)
+				sw.WriteLine(lenLine)
+				sw.WriteLine(otherLines)
 				sw.Close()
 
-				shellstring = reportFilespecNew
+				reportToRun = reportFilespecNew
 
 				' The quoted path is used only in log text.
-				defaultAlarmTime = """" & reportFilespecNew & """"
+				quotedReportToRun = """" & reportFilespecNew & """"
 			Else
 
-				shellstring = reportFilespecOriginal
+				reportToRun = reportFilespecOriginal
 
-				defaultAlarmTime = """" & reportFilespecOriginal & """"
+				quotedReportToRun = """" & reportFilespecOriginal & """"
 
 				' An unchanged report yields a CSV name without "_Scheduled_Report".
 				csvFileName = Constants.ASI_FOLDER & "WebLink\System.3\History\Reports\" & reportpath & reportfile & Format(Date.Now(), "-yyyy-MM-dd") & ".csv"
 			End If
 
-			If File.Exists(shellstring) Then
+			If File.Exists(reportToRun) Then
 				Dim response As System.Net.WebResponse
 				' The report path goes into the query string as is, spaces and backslashes
 				' included.
-				Dim wlURL As String = "http://localhost:" & main.weblinkPortNumber & "/?sys=-report " & shellstring
+				Dim wlURL As String = "http://localhost:" & main.weblinkPortNumber & "/?sys=-report " & reportToRun
 				Dim request As Net.WebRequest = System.Net.WebRequest.Create(wlURL)
 
 				File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": Weblink post:" & wlURL & vbCrLf)
@@ -308,10 +308,10 @@ Module Reports
 
 				' The mail step runs right after the response and only checks whether the CSV
 				' exists.
-				File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report file = " & shellstring & vbCrLf)
+				File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report file = " & reportToRun & vbCrLf)
 			Else
 				' This is logged but not returned, so the mail step reports the missing CSV.
-				File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report (" & defaultAlarmTime & ") does not exist " & vbCrLf)
+				File.AppendAllText(main.LogFileName, Format(Now, "hh:mm:sst").ToLower & ": report (" & quotedReportToRun & ") does not exist " & vbCrLf)
 			End If
 		Catch ex As Exception
 			' Any failure returns before mailing. Finally still runs.
@@ -362,16 +362,16 @@ Module Reports
         Return securePass
     End Function
 
-    Public Sub text()
+    Public Sub RunNotepadAsAdministrator()
 
-        Dim filename As String = "Administrator"
+        Dim userName As String = "Administrator"
 
         Dim password As SecureString = ConvertToSecureString("my password")
         Const domain As String = Nothing
-        Dim verb As String = "notepad.exe"
+        Dim program As String = "notepad.exe"
 
         Try
-            System.Diagnostics.Process.Start(verb, filename, password, domain)
+            System.Diagnostics.Process.Start(program, userName, password, domain)
         Catch ex As Exception
         End Try
     End Sub

@@ -186,12 +186,12 @@ Public Class main
 
         Dim frequency As Double
 
-        Dim personalEmail As Boolean = False
+        Dim bTooEarly As Boolean = False
         Dim freqFilter As Double
         Dim stimeFilter As String
         Dim todayFilter As Date
         Dim lastSendDate As Date
-        Dim bRestartWeblink As Boolean
+        Dim bWeblinkRunning As Boolean
 
         Dim DaysBack As Integer
 
@@ -217,7 +217,7 @@ Public Class main
             ' running a second pass.
             skipProcessing = True
             bThisTickRuns = True
-            bRestartWeblink = False
+            bWeblinkRunning = False
 
             '*************** determine if WebLink is running as a service.  If it is, try to start it.
             If (isServiceInstalled("weblinksvc")) Then
@@ -230,21 +230,21 @@ Public Class main
                         ' conversion to Boolean.
                         If (autoStartWeblink) Then
                             serviceController.Start()
-                            bRestartWeblink = True
+                            bWeblinkRunning = True
                             File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": started WebLink service, exiting " & Environment.NewLine)
                         End If
                     Else
-                        bRestartWeblink = True
+                        bWeblinkRunning = True
                     End If
                 Catch ex As Exception
-                    bRestartWeblink = False
+                    bWeblinkRunning = False
 
                 End Try
             End If
 
-            ' After launching WebLink.exe, bRestartWeblink stays False, so this tick still ends at
+            ' After launching WebLink.exe, bWeblinkRunning stays False, so this tick still ends at
             ' the not-running check below and reports wait for the next tick.
-            If Not (bRestartWeblink) Then
+            If Not (bWeblinkRunning) Then
                 Dim bstartWeblinkExe As Boolean = True
                 While (bstartWeblinkExe)
                     ' A nonzero result under either process name counts as WebLink running.
@@ -263,18 +263,18 @@ Public Class main
                             End If
                         Else
                             ' weblink is running
-                            bRestartWeblink = True
+                            bWeblinkRunning = True
                             Exit While
                         End If
                     Else
-                        bRestartWeblink = True
+                        bWeblinkRunning = True
                         Exit While
                     End If
                 End While
 
             End If
 
-            If Not (bRestartWeblink) Then
+            If Not (bWeblinkRunning) Then
                 If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": WebLink is not running " & Environment.NewLine)
                 Exit Sub
             Else
@@ -298,7 +298,7 @@ Public Class main
                     stimeFilter = Format(todayFilter, "dd.MM.yyyy, ") & Format(sendDeliveryTime, "HH:mm:ss")
                 Else
                     'time to send this report has not arrived yet
-                    personalEmail = True
+                    bTooEarly = True
                 End If
             End If
 
@@ -308,7 +308,7 @@ Public Class main
 
             If (DEBUG_MODE_LINE_DETAIL = True) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": freqFilter = " & freqFilter & ", stimefilter = " & stimeFilter & Environment.NewLine)
 
-            If (personalEmail = False) Then
+            If (bTooEarly = False) Then
                 Dim dbReader As FbDataReader
 
                 If (openDB(mainDBconnection)) Then
@@ -328,8 +328,6 @@ Public Class main
 
                     dbReader = oCmd.ExecuteReader()
                     While dbReader.Read()
-                        Dim sBlahTest As Object = dbReader.GetValue(0)
-                        Dim messageDirectory As String = sBlahTest.ToString
                         Dim forceSend As Integer = 0
 
                         If (Not IsDBNull(dbReader("FORCE_SEND"))) Then
@@ -357,8 +355,8 @@ Public Class main
                             If (DEBUG_MODE_LINE_DETAIL = True) And (bArchiveOnly_noEmails = False) Then File.AppendAllText(LogFileName, Format(Now, "hh:mm:sst").ToLower() & ": """ & dbReader.GetValue(1) & """ emailed to " & dbReader.GetValue(5) & ", for " & dbReader.GetValue(4) & " (" & dbReader.GetValue(2) & ")" & vbCrLf)
                             Dim bSendReport As Boolean
 
-                            Dim filterEBD2 As Date
-                            Dim LastDayOfPreviousMonth As Date
+                            Dim firstOfThisMonth As Date
+                            Dim dayInPreviousMonth As Date
 
                             ' Forced rows start as sendable. A FREQINDEX matching no Case keeps
                             ' this value and DaysBack of 1.
@@ -406,11 +404,11 @@ Public Class main
                                         Else
                                             ' On days 2 to 15 the reference date is the 1st of
                                             ' this month; from the 17th on it is the 16th.
-                                            Dim day16OfthisMonth As Date = New Date(Now.Year, Now.Month, 1)
+                                            Dim halfMonthStart As Date = New Date(Now.Year, Now.Month, 1)
                                             If (day16 < Now.Day) Then
-                                                day16OfthisMonth = New Date(Now.Year, Now.Month, day16)
+                                                halfMonthStart = New Date(Now.Year, Now.Month, day16)
                                             End If
-                                            If (forceSend <> 0) Or (Date.Compare(lastSendDate.Date, day16OfthisMonth.Date) < 0) Then
+                                            If (forceSend <> 0) Or (Date.Compare(lastSendDate.Date, halfMonthStart.Date) < 0) Then
                                                 'CANDIDATE: last send date is before the reference date
                                                 bSendReport = True
                                                 DaysBack = 16
@@ -422,12 +420,12 @@ Public Class main
                                     ' A send is due when the last send falls in an earlier month
                                     ' or year than today.
                                     bSendReport = (forceSend <> 0) Or ((lastSendDate.Date < Now.Date) And ((lastSendDate.Year < Now.Year) Or (lastSendDate.Month < Now.Month)))
-                                    filterEBD2 = New Date(Now.Year, Now.Month, 1)
+                                    firstOfThisMonth = New Date(Now.Year, Now.Month, 1)
                                     ' Going back 7 days from the 1st always lands in the previous
                                     ' month, so DaysBack is that month's length. In March it is 28
                                     ' or 29.
-                                    LastDayOfPreviousMonth = DateAdd(DateInterval.Day, -7, filterEBD2)
-                                    DaysBack = DateTime.DaysInMonth(LastDayOfPreviousMonth.Year, LastDayOfPreviousMonth.Month)
+                                    dayInPreviousMonth = DateAdd(DateInterval.Day, -7, firstOfThisMonth)
+                                    DaysBack = DateTime.DaysInMonth(dayInPreviousMonth.Year, dayInPreviousMonth.Month)
 
                                 Case 90.0  ' 3 months -> last day of the quarter -> March 31, June 30, Sept 30, Dec 31
                                     ' Due in a quarter's first month, once: the last send is before
@@ -478,8 +476,7 @@ Public Class main
                                     ' An empty return means success. The argument before the user
                                     ' ID is True when the report should be e-mailed rather than
                                     ' only archived.
-                                    errorOutputReturnFromReport = sendReport(CStr(dbReader.GetValue(0)), CStr(dbReader.GetValue(1)), emailAddress, DaysBack, doSSL, returnemail, smtpServer, portNumber, senderEmail, senderPassword, CDbl(frequency), bUseDefaultSpan, Not bArchiveOnly_noEmails, CStr(dbReader.GetValue(4)), weblinkPortNumber)
-                                    personalEmail = False
+                                    errorOutputReturnFromReport = sendReport(CStr(dbReader.GetValue(0)), CStr(dbReader.GetValue(1)), emailAddress, DaysBack, doSSL, returnemail, smtpServer, portNumber, senderEmail, senderPassword, frequency, bUseDefaultSpan, Not bArchiveOnly_noEmails, CStr(dbReader.GetValue(4)), weblinkPortNumber)
 
                                     ' Only a successful run records the send time against
                                     ' SUBINDEX; other outcomes leave it untouched here.
