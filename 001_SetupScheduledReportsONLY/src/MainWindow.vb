@@ -366,7 +366,7 @@ Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub install7zip_LinkClicked(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles btn7zip.Click
+    Private Sub btn7zip_Click(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles btn7zip.Click
         System.Diagnostics.Process.Start("http://sourceforge.net/projects/sevenzip/files/7-Zip/4.65/7za465.zip/download/")
     End Sub
 
@@ -377,7 +377,6 @@ Public Class MainWindow
     Function openDB() As Boolean
         openDB = False
         Try
-            openDB = False
             Dim connectionString As String
             Dim objconnectionStringbuilder As New FbConnectionStringBuilder()
             ' Unlike Load, this does not reset to C:\ first, so the folder already chosen is kept
@@ -401,9 +400,6 @@ Public Class MainWindow
                 .Dialect = 3
             End With
 
-            Dim stringBuilderTest As New FbConnectionStringBuilder("User=SYSDBA;Password=masterkey;Database=" & _
-                    SOURCE_FOLDER & "_WEBLINK.FDB" & ";" & _
-                    "DataSource=localhost;Charset=NONE;")
             connectionString = objconnectionStringbuilder.ToString()
 
             myConnection = New FbConnection(connectionString)
@@ -578,25 +574,25 @@ Public Class MainWindow
     End Function
 
     Private Function ReportsOptionSet() As Boolean
-        Dim tempBool As Boolean = False
+        Dim reportsEnabled As Boolean = False
         Dim readerFile As StreamReader = Nothing
-        Dim temp As String = ""
+        Dim line As String = ""
         Try
             readerFile = New StreamReader(SOURCE_FOLDER & "_weblink.opt")
             Do
-                temp = readerFile.ReadLine
-                If Not temp Is Nothing Then
+                line = readerFile.ReadLine
+                If Not line Is Nothing Then
                     ' The match ignores case and must start at column 0. The first matching line
                     ' decides the result. With no such line, or on a read error, the result is
                     ' False.
-                    If temp.ToLower.IndexOf("reports=") = 0 Then
+                    If line.ToLower.IndexOf("reports=") = 0 Then
                         ' Mid is 1-based and "reports=" is 8 characters long, so character 9 is
                         ' the value. "Reports=1" gives True; "Reports=0" or "Reports=" gives
                         ' False.
-                        If Mid(temp, 9, 1) = "1" Then
-                            tempBool = True
+                        If Mid(line, 9, 1) = "1" Then
+                            reportsEnabled = True
                         Else
-                            tempBool = False
+                            reportsEnabled = False
                         End If
                         Exit Do
                     End If
@@ -608,7 +604,7 @@ Public Class MainWindow
             If Not readerFile Is Nothing Then readerFile.Close()
         End Try
 
-        ReportsOptionSet = tempBool
+        ReportsOptionSet = reportsEnabled
     End Function
 
 End Class
