@@ -366,7 +366,7 @@ Public Class MainWindow
         End Try
     End Sub
 
-    Private Sub btn7zip_Click(sender As System.Object, e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles btn7zip.Click
+    Private Sub btn7zip_Click(sender As System.Object, e As System.EventArgs) Handles btn7zip.Click
         System.Diagnostics.Process.Start("http://sourceforge.net/projects/sevenzip/files/7-Zip/4.65/7za465.zip/download/")
     End Sub
 
